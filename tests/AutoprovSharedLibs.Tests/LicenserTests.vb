@@ -27,6 +27,7 @@ Public Class LicenserTests
 
             Dim result As TResult = [call](If(trailingSlash, serverURI & "/", serverURI))
 
+            Assert.True(served.Wait(10000), "nothing was posted")
             Assert.Equal("/services.aspx?phone_licensing_x", served.Result.Path)
             Dim request = HelpersObnorelPublic.Data.DeserializeObject(Of Structures.Licensing.Request)(served.Result.Body, True, Consts.Security.RequestSaltKey)
             Assert.NotEqual(DateTime.MinValue, request.TimeStamp)
