@@ -416,7 +416,7 @@ Public Class Licenser
             Public Function v2018_ModifyQuantity(timeout As Int32, ByVal customerGUID As String, ByVal licenseGUID As String, ByVal licenseCounter As Int32, ByVal factor As Double) As Boolean
                 ' v2018 requests carry their data in the nested v2018data object, leaving the
                 ' top-level license fields unset.
-                Dim requestData__ As New Structures.Licensing.Request With {
+                Dim reqDataLicense As New Structures.Licensing.Request With {
                     .TimeStamp = Now,
                     .RequestType = Structures.Licensing.RequestType.v2018_ModifyQuantity,
                     .ShopCustomerGUID = customerGUID,
@@ -430,7 +430,7 @@ Public Class Licenser
                 Dim serviceURI As String = BuildServiceURI(pLicenseServerURI)
 
                 Dim requestData As Byte() = HelpersObnorelPublic.Data.SerializeObject(
-                    requestData__,
+                    reqDataLicense,
                     True,
                     Consts.Security.RequestSaltKey
                 )
@@ -454,7 +454,7 @@ Public Class Licenser
             ''' keep their defaults.
             ''' </summary>
             Public Function v2018_ModifyLicenseDate(timeout As Int32, ByVal customerGUID As String, ByVal licenseGUID As String, ByVal licenseDate As DateTime) As Boolean
-                Dim requestData__ As New Structures.Licensing.Request With {
+                Dim reqDataLicense As New Structures.Licensing.Request With {
                     .TimeStamp = Now,
                     .RequestType = Structures.Licensing.RequestType.v2018_ModifyLicenseDate,
                     .ShopCustomerGUID = customerGUID,
@@ -467,7 +467,7 @@ Public Class Licenser
                 Dim serviceURI As String = BuildServiceURI(pLicenseServerURI)
 
                 Dim requestData As Byte() = HelpersObnorelPublic.Data.SerializeObject(
-                    requestData__,
+                    reqDataLicense,
                     True,
                     Consts.Security.RequestSaltKey
                 )
@@ -490,7 +490,7 @@ Public Class Licenser
             ''' the merge is a single server call.
             ''' </summary>
             Public Function v2018_MergeLicenses(timeout As Int32, ByVal customerGUID As String, ByVal licenseGUID As String, ByVal licenseCounter As Int32, ByVal factor As Double, ByVal licenseDate As DateTime, ByVal otherLicenseGUID As String) As Boolean
-                Dim requestData__ As New Structures.Licensing.Request With {
+                Dim reqDataLicense As New Structures.Licensing.Request With {
                     .TimeStamp = Now,
                     .RequestType = Structures.Licensing.RequestType.v2018_MergeLicenses,
                     .ShopCustomerGUID = customerGUID,
@@ -506,7 +506,7 @@ Public Class Licenser
                 Dim serviceURI As String = BuildServiceURI(pLicenseServerURI)
 
                 Dim requestData As Byte() = HelpersObnorelPublic.Data.SerializeObject(
-                    requestData__,
+                    reqDataLicense,
                     True,
                     Consts.Security.RequestSaltKey
                 )
@@ -528,7 +528,7 @@ Public Class Licenser
             ''' One request type covers both activation and deactivation; IsActive selects which.
             ''' </summary>
             Public Function v2018_SetLicenseActivation(timeout As Int32, ByVal customerGUID As String, ByVal licenseGUID As String, ByVal IsActive As Boolean) As Boolean
-                Dim requestData__ As New Structures.Licensing.Request With {
+                Dim reqDataLicense As New Structures.Licensing.Request With {
                     .TimeStamp = Now,
                     .RequestType = Structures.Licensing.RequestType.v2018_SetLicenseActivation,
                     .ShopCustomerGUID = customerGUID,
@@ -541,7 +541,7 @@ Public Class Licenser
                 Dim serviceURI As String = BuildServiceURI(pLicenseServerURI)
 
                 Dim requestData As Byte() = HelpersObnorelPublic.Data.SerializeObject(
-                    requestData__,
+                    reqDataLicense,
                     True,
                     Consts.Security.RequestSaltKey
                 )
