@@ -339,7 +339,7 @@ Public Class Licenser
 
                 Dim serviceURI As String = BuildServiceURI(pLicenseServerURI)
 
-                Dim reqDataDevice As New Structures.Licensing.Request With {
+                Dim reqDataLicense As New Structures.Licensing.Request With {
                     .TimeStamp = Now,
                     .RequestType = Structures.Licensing.RequestType.UpdateLicenseCode,
                     .ShopCustomerGUID = customerGUID,
@@ -350,7 +350,7 @@ Public Class Licenser
                 }
 
                 Dim requestData As Byte() = HelpersObnorelPublic.Data.SerializeObject(
-                    reqDataDevice,
+                    reqDataLicense,
                     True,
                     Consts.Security.RequestSaltKey)
 
